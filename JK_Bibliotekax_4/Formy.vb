@@ -113,21 +113,33 @@ Public Module JK_Funkcje_Graficzne
         Blad
     End Enum
 
-    ' Hovering a button of the form shows its border in the colour of its FlatAppearance.
+    Private Pod_Kursorem As Control
+
+    ' Hovering a button of the form draws its border in the colour of its FlatAppearance.
     Public Sub JK_Dodaj_Handler_MouseEnter_Leave(Forma As Form)
         For Each przycisk As Button In Forma.Controls.OfType(Of Button)()
-            AddHandler przycisk.MouseEnter, Sub(s, e) s.FlatStyle = FlatStyle.Flat
-            AddHandler przycisk.MouseLeave, Sub(s, e) s.FlatStyle = FlatStyle.Standard
+            AddHandler przycisk.MouseEnter, Sub(s, e)
+                                                Pod_Kursorem = s
+                                                s.Invalidate()
+                                            End Sub
+            AddHandler przycisk.MouseLeave, Sub(s, e)
+                                                Pod_Kursorem = Nothing
+                                                s.Invalidate()
+                                            End Sub
+            AddHandler przycisk.Paint, Sub(s, e)
+                                           If przycisk Is Pod_Kursorem Then e.Graphics.DrawRectangle(New Pen(przycisk.FlatAppearance.BorderColor, 2), 1, 1, przycisk.Width - 2, przycisk.Height - 2)
+                                       End Sub
         Next
     End Sub
 
     ' A message window; "|" in the text starts a new line.
     Public Sub JK_Komunikat(Tlo As _Tlo, Ikona As _Ikona, Tytul As String, Tekst As String)
-        Dim okno As New Form With {.Text = Tytul, .BackColor = If(Tlo = _Tlo.Zielony, Color.PaleGreen, Color.LightCoral), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .StartPosition = FormStartPosition.CenterScreen}
-        Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom, .BackColor = SystemColors.Control}
-        okno.Controls.Add(New Label With {.Text = Tekst.Replace("|", vbNewLine), .AutoSize = True, .Padding = New Padding(50, 10, 20, 10), .MinimumSize = New Size(300, 60),
-                          .Image = If(Ikona = _Ikona.Ok, SystemIcons.Information, SystemIcons.Error).ToBitmap, .ImageAlign = ContentAlignment.MiddleLeft})
-        okno.Controls.Add(ok)
+        Dim okno As New Form With {.Text = Tytul, .BackColor = If(Tlo = _Tlo.Zielony, Color.PaleGreen, Color.LightCoral), .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterScreen}
+        Dim opis As New Label With {.Text = Tekst.Replace("|", vbNewLine), .AutoSize = True, .Location = New Point(60, 12)}
+        Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .BackColor = SystemColors.Control}
+        okno.Controls.AddRange({New PictureBox With {.Image = If(Ikona = _Ikona.Ok, SystemIcons.Information, SystemIcons.Error).ToBitmap, .Bounds = New Rectangle(12, 12, 32, 32)}, opis, ok})
+        okno.ClientSize = New Size(Math.Max(opis.PreferredWidth + 72, 250), opis.PreferredHeight + 60)
+        ok.Location = New Point(okno.ClientSize.Width - ok.Width - 12, okno.ClientSize.Height - ok.Height - 12)
         okno.AcceptButton = ok
         okno.ShowDialog()
     End Sub

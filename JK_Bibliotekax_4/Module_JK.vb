@@ -91,17 +91,20 @@ End Class
 Public Module JK_Rejestry
 
     Private Function Klucz() As String
-        Return "HKEY_CURRENT_USER\Software\JK\" & Application.ProductName
+        Return "Software\JK\" & Application.ProductName
     End Function
 
     Public Sub Rejestr_Zapisz(Nazwa As String, Wartosc As String, Globalny As Boolean)
-        Microsoft.Win32.Registry.SetValue(Klucz(), Nazwa, Wartosc)
+        ' Closing the key writes it at once; Mono keeps it in memory until then.
+        Using wpis As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Klucz())
+            wpis.SetValue(Nazwa, Wartosc)
+        End Using
     End Sub
 
     ' A setting never saved reads back as the default it was registered with.
     Public Function Rejestr_Odczytaj(Nazwa As String, Globalny As Boolean) As String
         Dim parametr As JK_Parametr = MyApp_Par.Concat(MyApp_Par_Optima).Concat(MyApp_Par_Dodatkowe).FirstOrDefault(Function(p) p.Nazwa = Nazwa)
-        Return If(Microsoft.Win32.Registry.GetValue(Klucz(), Nazwa, Nothing), parametr?.Domyslna)
+        Return If(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\" & Klucz(), Nazwa, Nothing), parametr?.Domyslna)
     End Function
 
 End Module

@@ -99,13 +99,15 @@ Public Class Testy
     End Sub
 
     <Fact>
-    Public Sub Przycisk_pod_kursorem_pokazuje_niebieska_ramke()
+    Public Sub Przycisk_pod_kursorem_ma_niebieska_ramke()
         Otworz()
-        GetType(Control).GetMethod("OnMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Okno.Button_Eksportuj, {EventArgs.Empty})
-        Assert.Equal(FlatStyle.Flat, Okno.Button_Eksportuj.FlatStyle)
-        Assert.Equal(Color.Blue, Okno.Button_Eksportuj.FlatAppearance.BorderColor)
-        GetType(Control).GetMethod("OnMouseLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Okno.Button_Eksportuj, {EventArgs.Empty})
-        Assert.Equal(FlatStyle.Standard, Okno.Button_Eksportuj.FlatStyle)
+        Dim przycisk As Button = Okno.Button_Eksportuj
+        Dim obraz As New Bitmap(przycisk.Width, przycisk.Height)
+        For Each zdarzenie As String In {"OnMouseEnter", "OnMouseLeave"}
+            GetType(Control).GetMethod(zdarzenie, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(przycisk, {EventArgs.Empty})
+            przycisk.DrawToBitmap(obraz, przycisk.ClientRectangle)
+            Assert.Equal(zdarzenie = "OnMouseEnter", obraz.GetPixel(1, 20).ToArgb = Color.Blue.ToArgb)
+        Next
     End Sub
 
     <Fact>
