@@ -29,7 +29,8 @@ Public Class Form_Opcje
 
     Public Sub New()
         Text = "Opcje"
-        Size = New Size(600, 300)
+        Size = New Size(600, 330)
+        StartPosition = FormStartPosition.Manual
         Dim zapisz As New Button With {.Text = "Zapisz", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
         AddHandler zapisz.Click, Sub()
                                      For Each pole As Control In Pola.Controls
@@ -38,6 +39,7 @@ Public Class Form_Opcje
                                  End Sub
         Controls.Add(Pola)
         Controls.Add(zapisz)
+        Controls.Add(New Button With {.Text = "Anuluj", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Bottom})
     End Sub
 
     ' The fields are filled from the settings each time the window shows.

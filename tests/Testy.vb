@@ -99,6 +99,14 @@ Public Class Testy
     End Sub
 
     <Fact>
+    Public Sub Anulowanie_ustawien_przy_zlej_bazie_nie_pozwala_na_start()
+        JK_Bibliotekax_4.Rejestr_Zapisz("Baza", "BRAK", False)
+        Dim forma As New JK_Bibliotekax_4.Form_Pusta
+        Odpowiedz(Sub() JK_Bibliotekax_4.Ustal_Connection(forma), Sub(opcje) Kliknij(opcje, "Anuluj"))
+        Assert.False(forma.Tag)
+    End Sub
+
+    <Fact>
     Public Sub Przycisk_pod_kursorem_ma_niebieska_ramke()
         Otworz()
         Dim przycisk As Button = Okno.Button_Eksportuj
