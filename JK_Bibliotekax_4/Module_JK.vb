@@ -40,8 +40,7 @@ Public Module Module_JK
 
     ' Adds a line to the log window. A leading #C (red), #P (blue) or #S (grey) sets its colour and stays in the text.
     Public Sub Form_Status_Dodaj_Opis(Opis As String)
-        If Okno_Status Is Nothing OrElse Okno_Status.IsDisposed Then Okno_Status = New JK_Form_Status
-        Okno_Status.Show()
+        Okno_Statusu().Show()
         With Okno_Status.Opis
             .SelectionStart = .TextLength
             .SelectionColor = If(Opis.StartsWith("#C"), Color.Red, If(Opis.StartsWith("#P"), Color.Blue, If(Opis.StartsWith("#S"), Color.Gray, Color.Black)))
@@ -57,10 +56,16 @@ Public Module Module_JK
 
     ' Marks an operation's start, with a fresh log, and its end.
     Public Sub JK_Powiedz(Start As Boolean)
-        If Start AndAlso Okno_Status IsNot Nothing Then Okno_Status.Opis.Clear()
+        If Start Then Okno_Statusu().Opis.Clear()
         Cursor.Current = If(Start, Cursors.WaitCursor, Cursors.Default)
         Form_Status_Dodaj_Opis("#S" & If(Start, "Początek: ", "Koniec: ") & Now)
     End Sub
+
+    ' The log window, made anew when the user has closed it.
+    Private Function Okno_Statusu() As JK_Form_Status
+        If Okno_Status Is Nothing OrElse Okno_Status.IsDisposed Then Okno_Status = New JK_Form_Status
+        Return Okno_Status
+    End Function
 
     Public Sub Obsluga_Bledu_Microsoft_ACE_OLEDB_12_0(Komunikat As String)
         JK_Komunikat(_Tlo.Czerwony, _Ikona.Blad, "Błąd odczytu pliku", "Nie można odczytać pliku XLS.||" & Komunikat)
