@@ -1,7 +1,6 @@
 ' Stand-in for the System.Data.SqlClient members that JK_Bibliotekax_4 calls, compiled into the library: SQL Server
-' can't be had here. The company database is the SQLite file <Initial Catalog>.db in the folder named by the
-' variable JK_OPTIMA_BAZY, attached under the name CDN. The SQL goes on unchanged but for SELECT TOP n, which
-' becomes LIMIT n.
+' can't be had here. The database of the Initial Catalog is the stand-ins' company database (see Baza_Firmy.vb).
+' The SQL goes on unchanged but for SELECT TOP n, which becomes LIMIT n.
 
 Namespace Global.System.Data.SqlClient
 
@@ -15,13 +14,9 @@ Namespace Global.System.Data.SqlClient
         End Sub
 
         Public Sub Open()
-            Dim plik As String = Path.Combine(If(Environment.GetEnvironmentVariable("JK_OPTIMA_BAZY"), "."), Baza & ".db")
+            Dim plik As String = Plik_Firmy(Baza)
             If Not File.Exists(plik) Then Throw New Exception("Nie można otworzyć bazy danych " & Baza)
-            Polaczenie = New SqliteConnection("Data Source=:memory:")
-            Polaczenie.Open()
-            Dim cmd As New SqliteCommand("ATTACH DATABASE @plik AS CDN", Polaczenie)
-            cmd.Parameters.AddWithValue("@plik", plik)
-            cmd.ExecuteNonQuery()
+            Polaczenie = Polacz_Z_Firma(plik)
         End Sub
 
     End Class

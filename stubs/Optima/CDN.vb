@@ -1,7 +1,6 @@
 ' Stand-in for the Optima ERP's COM objects CDNBase and CDNTwrb1 (Optima, a host program, and COM can't be had
-' here): only the members that Form1 and JK_Bibliotekax_4 call. The data lives in the company database, the SQLite
-' file <company>.db in the folder named by the variable JK_OPTIMA_BAZY, attached under the name CDN; Save writes
-' what the session added, changed and deleted.
+' here): only the members that Form1 and JK_Bibliotekax_4 call. The data lives in the company database (see
+' Baza_Firmy.vb); Save writes what the session added, changed and deleted.
 
 Namespace CDNBase
 
@@ -9,7 +8,7 @@ Namespace CDNBase
 
         ' Logs the operator in to the company; the modules asked for are taken as given.
         Public Function Login(Operator_Akronim As String, Haslo As String, Firma As String, Moduly As String) As LoginClass
-            Dim plik As String = Path.Combine(If(Environment.GetEnvironmentVariable("JK_OPTIMA_BAZY"), "."), Firma & ".db")
+            Dim plik As String = Plik_Firmy(Firma)
             If Not File.Exists(plik) Then Throw New Exception("Brak firmy " & Firma)
             Return New LoginClass With {.Plik = plik}
         End Function
@@ -42,7 +41,7 @@ Namespace CDNBase
 
         ' Writes the rows added, changed and deleted in this session, in one transaction.
         Public Sub Save()
-            Using conn As SqliteConnection = Polacz(), tr As SqliteTransaction = conn.BeginTransaction()
+            Using conn As SqliteConnection = Polacz_Z_Firma(Plik), tr As SqliteTransaction = conn.BeginTransaction()
                 For Each dt As DataTable In Tabele
                     Dim kolumny = dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray()
                     Dim klucz As String = kolumny(0) & " = @" & kolumny(0)
@@ -68,7 +67,7 @@ Namespace CDNBase
 
         Friend Function Pobierz(sql As String, ParamArray Wartosci() As Object) As DataTable
             Dim dt As New DataTable
-            Using conn As SqliteConnection = Polacz(), cmd As New SqliteCommand(sql, conn)
+            Using conn As SqliteConnection = Polacz_Z_Firma(Plik), cmd As New SqliteCommand(sql, conn)
                 For i As Integer = 0 To Wartosci.Length - 1
                     cmd.Parameters.AddWithValue("@p" & i, Wartosci(i))
                 Next
@@ -92,15 +91,6 @@ Namespace CDNBase
             If Ostatnie_Id.TryGetValue(dt.TableName, ostatnie) Then id = Math.Max(id, ostatnie + 1)
             Ostatnie_Id(dt.TableName) = id
             Return id
-        End Function
-
-        Private Function Polacz() As SqliteConnection
-            Dim conn As New SqliteConnection("Data Source=:memory:")
-            conn.Open()
-            Dim cmd As New SqliteCommand("ATTACH DATABASE @plik AS CDN", conn)
-            cmd.Parameters.AddWithValue("@plik", Plik)
-            cmd.ExecuteNonQuery()
-            Return conn
         End Function
 
     End Class
