@@ -40,8 +40,9 @@ Public Module Module_JK
 
     ' Adds a line to the log window. A leading #C (red), #P (blue) or #S (grey) sets its colour and stays in the text.
     Public Sub Form_Status_Dodaj_Opis(Opis As String)
-        Okno_Statusu().Show()
-        With Okno_Status.Opis
+        Dim okno As JK_Form_Status = Okno_Statusu()
+        okno.Show()
+        With okno.Opis
             .SelectionStart = .TextLength
             .SelectionColor = If(Opis.StartsWith("#C"), Color.Red, If(Opis.StartsWith("#P"), Color.Blue, If(Opis.StartsWith("#S"), Color.Gray, Color.Black)))
             .AppendText(Opis & vbNewLine)

@@ -18,7 +18,6 @@ Public Class Testy
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Okno?.Close()
-        Komunikaty.ForEach(AddressOf Console.WriteLine) : Try : Console.WriteLine(Log()) : Catch : End Try
     End Sub
 
     Private Function Baza(Sql As String) As DataTable
@@ -75,8 +74,8 @@ Public Class Testy
         Odpowiedz(AddressOf Okno.Button_Wczytaj.PerformClick, Plik(Nazwa))
     End Sub
 
-    Private Function Log() As String
-        Return Application.OpenForms.OfType(Of JK_Bibliotekax_4.JK_Form_Status).First.Controls(0).Text
+    Private Function Log() As RichTextBox
+        Return Application.OpenForms.OfType(Of JK_Bibliotekax_4.JK_Form_Status).First.Controls(0)
     End Function
 
     <Fact>
@@ -150,10 +149,10 @@ Public Class Testy
         Assert.Equal({"1;R1;STÓŁ ZWYKŁY;szt;1;1", "1;R2;STÓŁ MAŁY;szt;2,5;1"}, Wiersze("SELECT PdR_TwrId, PdR_Kod, PdR_Nazwa, PdR_JM, PdR_Ilosc, PdR_Domyslna FROM ProdReceptury ORDER BY PdR_Kod"))
         Assert.Equal({"R1;BLAT;1;szt;MAGAZYN", "R1;NOGA;4;szt;MAGAZYN", "R1;WKRET;0,5;;MAGAZYN", "R2;NOGA;2,5;szt;"},
                      Wiersze("SELECT PdR_Kod, Twr_Kod, PdS_Ilosc, PdS_Jm, Mag_Symbol FROM ProdSkladniki JOIN ProdReceptury ON PdS_PdRId = PdR_PdRId JOIN Towary ON PdS_TwrId = Twr_TwrId LEFT JOIN Magazyny ON PdS_MagId = Mag_MagId ORDER BY 1, 2"))
-        Dim log As RichTextBox = Application.OpenForms.OfType(Of JK_Bibliotekax_4.JK_Form_Status).First.Controls(0)
+        Dim opis As RichTextBox = Log()
         For Each brak As String In {"#C          Brak jednostki szt ustawionej na towarze WKRET", "#C          Brak magazynu o symbolu BRAKMAG", "#C          Brak towaru BRAK", "#CBrak towaru (BLAT) lub towar nie jest złożony!"}
-            log.Select(log.Text.IndexOf(brak), brak.Length)
-            Assert.Equal(Color.Red, log.SelectionColor)
+            opis.Select(opis.Text.IndexOf(brak), brak.Length)
+            Assert.Equal(Color.Red, opis.SelectionColor)
         Next
         Assert.False(Okno.Button_Zapisz.Enabled)
     End Sub
@@ -165,13 +164,13 @@ Public Class Testy
         Okno.Button_Zapisz.PerformClick()
         Wczytaj("Receptury_Zmiana.xlsx")
         Okno.Button_Zapisz.PerformClick()
-        Assert.Contains("#P     Receptura R1 do towau: STOL już istnieje - pomijam ją.", Log())
+        Assert.Contains("#P     Receptura R1 do towau: STOL już istnieje - pomijam ją.", Log().Text)
         Assert.Equal({"STÓŁ ZWYKŁY;1"}, Wiersze("SELECT PdR_Nazwa, PdR_Ilosc FROM ProdReceptury WHERE PdR_Kod = 'R1'"))
 
         CType(Okno.Controls("CheckBox_Aktualizuj_Receptury"), CheckBox).Checked = True
         Wczytaj("Receptury_Zmiana.xlsx")
         Okno.Button_Zapisz.PerformClick()
-        Assert.Contains("#S     Kasowanie zbędnej pozycji receptury WKRET", Log())
+        Assert.Contains("#S     Kasowanie zbędnej pozycji receptury WKRET", Log().Text)
         Assert.Equal({"STÓŁ NOWY;2"}, Wiersze("SELECT PdR_Nazwa, PdR_Ilosc FROM ProdReceptury WHERE PdR_Kod = 'R1'"))
         Assert.Equal({"BLAT;2;szt;MAGAZYN", "NOGA;4;szt;PROD"},
                      Wiersze("SELECT Twr_Kod, PdS_Ilosc, PdS_Jm, Mag_Symbol FROM ProdSkladniki JOIN ProdReceptury ON PdS_PdRId = PdR_PdRId JOIN Towary ON PdS_TwrId = Twr_TwrId JOIN Magazyny ON PdS_MagId = Mag_MagId WHERE PdR_Kod = 'R1' ORDER BY 1"))
