@@ -63,6 +63,7 @@ Public Class Form1
         ' Read once before the loop, so every recipe in one run gets the same default flag. " tak"
         ' gives 1, and anything not equal to TAK gives 0.
         Dim ust_domyslna As Integer = IIf(JK_Rejestry.Rejestr_Odczytaj("Czy ustawiać nową recepturę jako domyślną <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", 1, 0)
+        Dim rezultat As Boolean = False
         For Each row As System.Data.DataRow In _DataTable.Rows
 
             mm += 1
@@ -71,7 +72,7 @@ Public Class Form1
 
             Try
 
-                Dim rezultat As Boolean = False
+                rezultat = False
                 ' Each row gets its own session, saved only when the row gets through. A failing
                 ' row then does not stop the other rows from being saved.
                 JK_OPT_Sesja = JK_OPT_Login.CreateSession()
@@ -272,9 +273,10 @@ Public Class Form1
 
         Next
 
-        ' Saves the session left from the last row once more. An error here is only logged.
+        ' Saves the session left from the last row once more, only when that row got through. An
+        ' error here is only logged.
         Try
-            JK_OPT_Sesja.Save()
+            If rezultat Then JK_OPT_Sesja.Save()
 
         Catch ex As Exception
             Form_Status_Dodaj_Opis("#CBłąd zapisu sesji ! " & vbNewLine & vbNewLine & ex.Message)
@@ -296,7 +298,6 @@ Public Class Form1
 
     Private Sub Button_Wczytaj_Click(sender As Object, e As EventArgs) Handles Button_Wczytaj.Click
         Wczytaj_XLS()
-        Button_Zapisz.Enabled = True
     End Sub
 
 
@@ -319,12 +320,13 @@ Public Class Form1
 
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
 
+            Dim conn As OleDbConnection = Nothing
             Try
                 ' HDR=YES takes column names from the first row, so the sheet headers must match
                 ' the names used in the import code. IMEX=1 reads mixed-type columns as text.
                 Dim connstring As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties='Excel 12.0;HDR=YES;IMEX=1';"
 
-                Dim conn As OleDbConnection = New OleDbConnection(connstring)
+                conn = New OleDbConnection(connstring)
                 conn.Open()
 
 
@@ -356,6 +358,8 @@ Public Class Form1
                 Button_Zapisz.Text = "Rozpocznij import (" & _DataTable.Rows.Count & " / " & _DataTable2.Rows.Count & ")"
 
             Catch ex As Exception
+                ' A missing sheet or a failed Fill must not leave the workbook open.
+                If conn IsNot Nothing Then conn.Dispose()
                 JK_Progres_Ukryj(JK_Progres)
                 Obsluga_Bledu_Microsoft_ACE_OLEDB_12_0(ex.Message)
 
@@ -408,43 +412,47 @@ Public Class Form1
 
             Dim SWd As New StreamWriter((JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Nag_" & d & ".csv").ToString, True)
             Dim SWs As New StreamWriter((JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Elem_" & d & ".csv").ToString, True)
+            Try
 
-            ' Only recipes of active goods are exported, ordered by good and recipe code. Demo
-            ' mode limits this to 5 recipes.
-            Dim dt As DataTable = Tabela_Select(IIf(demo, " TOP  5 ", "") & "PdR_PdRId, Twr_Kod, PdR_Kod, PdR_Nazwa, PdR_JM, PdR_Ilosc, PdR_Domyslna", "CDN.ProdReceptury INNER JOIN CDN.Towary ON CDN.ProdReceptury.PdR_TwrId = CDN.Towary.Twr_TwrId", " (CDN.Towary.Twr_NieAktywny = 0) ", "Twr_Kod, PdR_Kod")
-            ' Components are all loaded once and filtered per recipe by PdS_PdRId. The inner join
-            ' leaves out components whose warehouse has no row in CDN.Magazyny.
-            Dim dt2 As DataTable = Tabela_Select("Twr_Kod, PdS_Ilosc, PdS_Jm, Mag_Symbol, PdS_PdRId", "CDN.ProdSkladniki INNER JOIN CDN.Towary ON CDN.ProdSkladniki.PdS_TwrId = CDN.Towary.Twr_TwrId INNER JOIN CDN.Magazyny ON CDN.ProdSkladniki.PdS_MagId = CDN.Magazyny.Mag_MagId", "", "Twr_Kod")
+                ' Only recipes of active goods are exported, ordered by good and recipe code. Demo
+                ' mode limits this to 5 recipes.
+                Dim dt As DataTable = Tabela_Select(IIf(demo, " TOP  5 ", "") & "PdR_PdRId, Twr_Kod, PdR_Kod, PdR_Nazwa, PdR_JM, PdR_Ilosc, PdR_Domyslna", "CDN.ProdReceptury INNER JOIN CDN.Towary ON CDN.ProdReceptury.PdR_TwrId = CDN.Towary.Twr_TwrId", " (CDN.Towary.Twr_NieAktywny = 0) ", "Twr_Kod, PdR_Kod")
+                ' Components are all loaded once and filtered per recipe by PdS_PdRId. The inner join
+                ' leaves out components whose warehouse has no row in CDN.Magazyny.
+                Dim dt2 As DataTable = Tabela_Select("Twr_Kod, PdS_Ilosc, PdS_Jm, Mag_Symbol, PdS_PdRId", "CDN.ProdSkladniki INNER JOIN CDN.Towary ON CDN.ProdSkladniki.PdS_TwrId = CDN.Towary.Twr_TwrId INNER JOIN CDN.Magazyny ON CDN.ProdSkladniki.PdS_MagId = CDN.Magazyny.Mag_MagId", "", "Twr_Kod")
 
-            Dim s As Object
-            For Each row As DataRow In dt.Rows
+                Dim s As Object
+                For Each row As DataRow In dt.Rows
 
-                s = row("Twr_Kod") & ";"
-                s &= row("PdR_Kod") & ";"
-                s &= row("PdR_Nazwa") & ";"
-                s &= row("PdR_JM") & ";"
-                s &= row("PdR_Ilosc") & ";"
-                s &= row("PdR_Domyslna")
+                    s = row("Twr_Kod") & ";"
+                    s &= row("PdR_Kod") & ";"
+                    s &= row("PdR_Nazwa") & ";"
+                    s &= row("PdR_JM") & ";"
+                    s &= row("PdR_Ilosc") & ";"
+                    s &= row("PdR_Domyslna")
 
-                SWd.WriteLine(s)
-                ' Flushing after each line keeps written rows on disk if a later row throws.
-                SWd.Flush()
-                Dim ss As Object
+                    SWd.WriteLine(s)
+                    ' Flushing after each line keeps written rows on disk if a later row throws.
+                    SWd.Flush()
+                    Dim ss As Object
 
 
-                For Each row2 As DataRow In dt2.Select(" (PdS_PdRId = " & row("PdR_PdRId") & ") ")
-                    ' The first column repeats the finished good's code from the header file.
-                    ss = row("Twr_Kod") & ";"
-                    ss &= row2("Twr_Kod") & ";"
-                    ss &= row2("PdS_Ilosc") & ";"
-                    ss &= row2("PdS_Jm") & ";"
-                    ss &= row2("Mag_Symbol")
-                    SWs.WriteLine(ss)
-                    SWs.Flush()
+                    For Each row2 As DataRow In dt2.Select(" (PdS_PdRId = " & row("PdR_PdRId") & ") ")
+                        ' The first column repeats the finished good's code from the header file.
+                        ss = row("Twr_Kod") & ";"
+                        ss &= row2("Twr_Kod") & ";"
+                        ss &= row2("PdS_Ilosc") & ";"
+                        ss &= row2("PdS_Jm") & ";"
+                        ss &= row2("Mag_Symbol")
+                        SWs.WriteLine(ss)
+                        SWs.Flush()
+                    Next
                 Next
-            Next
-            SWd.Close()
-            SWs.Close()
+            Finally
+                ' Closed also when the query or a write throws, so the files are not left open.
+                SWd.Close()
+                SWs.Close()
+            End Try
             JK_Komunikat(JK_Funkcje_Graficzne._Tlo.Zielony, JK_Funkcje_Graficzne._Ikona.Ok, "", "||Koniec eksportu danych.||Dane zapisane w plikach:|" & JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Nag_" & d & ".csv|" & JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Elem_" & d & ".csv")
         End If
 

@@ -121,7 +121,7 @@ Public Class Testy
     Public Sub Wczytanie_skoroszytu_liczy_receptury_i_pozycje()
         Otworz()
         Wczytaj("Receptury.xlsx")
-        Assert.Equal("Rozpocznij import (3 / 5)", Okno.Button_Zapisz.Text)
+        Assert.Equal("Rozpocznij import (4 / 5)", Okno.Button_Zapisz.Text)
         Wczytaj("Receptury_Duzo.xlsx")
         Assert.Equal("Rozpocznij import (5 / 5)", Okno.Button_Zapisz.Text)
     End Sub
@@ -132,6 +132,7 @@ Public Class Testy
         Odpowiedz(AddressOf Okno.Button_Wczytaj.PerformClick, Sub(dialog) Kliknij(dialog, "Cancel"))
         Assert.Equal(0, Okno._DataTable.Rows.Count)
         Assert.Empty(Komunikaty)
+        Assert.False(Okno.Button_Zapisz.Enabled)
     End Sub
 
     <Fact>
@@ -139,6 +140,7 @@ Public Class Testy
         Otworz()
         Wczytaj("Bez_Receptur.xlsx")
         Assert.Contains("Nie można odczytać pliku XLS", Komunikaty.Single)
+        Assert.False(Okno.Button_Zapisz.Enabled)
     End Sub
 
     <Fact>
