@@ -399,7 +399,7 @@ Public Class Form1
     End Sub
 #End Region
 
-    Private Sub Ekspoeruj_Receptury()
+    Private Sub Eksportuj_Receptury()
         Dim FBD As New FolderBrowserDialog
 
         FBD.ShowNewFolderButton = True
@@ -462,7 +462,7 @@ Public Class Form1
 
     Private Sub Button_Eksportuj_Click(sender As Object, e As EventArgs) Handles Button_Eksportuj.Click
         JK_Powiedz(True)
-        Ekspoeruj_Receptury()
+        Eksportuj_Receptury()
         JK_Powiedz(False)
     End Sub
 End Class
