@@ -85,41 +85,41 @@ Public Class Form1
                     Dim Towar As CDNTwrb1.Towar = JK_OPT_Sesja.CreateObject("CDN.Towary").Item("Twr_Kod = '" & row("Kod towaru złożonego").ToString.Trim.ToUpper.Replace("'", "''") & "' and Twr_Typ = 1 and Twr_Produkt = 1 ")
                     Form_Status_Dodaj_Opis("Dodaję recepturę do towau: " & Towar.Kod & " - " & Towar.Nazwa)
                     Dim RecepturyColl As CDNBase.ClientCollectionClass = Towar.RecepturyColl
-                    Dim NowaRecptura As New CDNTwrb1.RecepturaClass
+                    Dim NowaReceptura As New CDNTwrb1.RecepturaClass
 
                     JK_Stop("kasować ustawienie domyślna dla pozostałych receptur")
                     JK_Stop("sprawdzić komunikat:  Brak jednostki kg ustawionej na towarze WR 1")
 
-                    Dim NowaRecpturaBool As Boolean = False
+                    Dim NowaRecepturaBool As Boolean = False
                     Try
                         ' Any exception from this lookup is taken to mean the recipe does not
                         ' exist, and a new one is added under the same code.
-                        NowaRecptura = RecepturyColl.Item("PdR_Kod = '" & row("Kod receptury").ToString.Trim.ToUpper.Replace("'", "''") & "'")
+                        NowaReceptura = RecepturyColl.Item("PdR_Kod = '" & row("Kod receptury").ToString.Trim.ToUpper.Replace("'", "''") & "'")
 
                     Catch ex As Exception
 
-                        NowaRecptura = RecepturyColl.AddNew
+                        NowaReceptura = RecepturyColl.AddNew
                         ' The decimal point is turned into a comma before assignment, so "2.5"
                         ' becomes "2,5" for a comma-decimal conversion.
-                        NowaRecptura.Ilosc = row("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
-                        NowaRecptura.Kod = row("Kod receptury").ToString.Trim.ToUpper
-                        NowaRecptura.Nazwa = row("Nazwa receptury").ToString.Trim.ToUpper
-                        NowaRecptura.JM = row("JM").ToString.Trim
-                        NowaRecptura.Domyslna = ust_domyslna
+                        NowaReceptura.Ilosc = row("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
+                        NowaReceptura.Kod = row("Kod receptury").ToString.Trim.ToUpper
+                        NowaReceptura.Nazwa = row("Nazwa receptury").ToString.Trim.ToUpper
+                        NowaReceptura.JM = row("JM").ToString.Trim
+                        NowaReceptura.Domyslna = ust_domyslna
 
-                        NowaRecpturaBool = True
+                        NowaRecepturaBool = True
                     End Try
                     ' False means the recipe already exists. It is changed only when updating is
                     ' ticked, and skipped otherwise.
-                    If NowaRecpturaBool = False Then
+                    If NowaRecepturaBool = False Then
                         If CheckBox_Aktualizuj_Receptury.Checked = True Then
                             Form_Status_Dodaj_Opis("     Aktualizuję recepturę " & row("Kod receptury").ToString.Trim.ToUpper & " do towau: " & Towar.Kod)
 
-                            NowaRecptura.Kod = row("Kod receptury").ToString.Trim.ToUpper
-                            NowaRecptura.Ilosc = row("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
-                            NowaRecptura.Nazwa = row("Nazwa receptury").ToString.Trim.ToUpper
-                            NowaRecptura.JM = row("JM").ToString.Trim
-                            NowaRecptura.Domyslna = ust_domyslna
+                            NowaReceptura.Kod = row("Kod receptury").ToString.Trim.ToUpper
+                            NowaReceptura.Ilosc = row("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
+                            NowaReceptura.Nazwa = row("Nazwa receptury").ToString.Trim.ToUpper
+                            NowaReceptura.JM = row("JM").ToString.Trim
+                            NowaReceptura.Domyslna = ust_domyslna
 
                             Dim selected_row() As DataRow
                             ' Components are linked to the recipe by its code. Apostrophes are
@@ -143,7 +143,7 @@ Public Class Form1
                                         ' An existing component is matched by its good's ID. If
                                         ' the sheet lists the same good twice, the later row
                                         ' overwrites the earlier one's quantity.
-                                        NowySkladnik = NowaRecptura.Skladniki.Item(" PdS_TwrId = " & Towar_skladnik.ID & " ")
+                                        NowySkladnik = NowaReceptura.Skladniki.Item(" PdS_TwrId = " & Towar_skladnik.ID & " ")
                                         NowySkladnik.IloscJM = row_skladnik("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
                                         Try
                                             NowySkladnik.JM = row_skladnik("JM").ToString.Trim
@@ -154,7 +154,7 @@ Public Class Form1
                                         Form_Status_Dodaj_Opis_Debug("#S          ustawiono: IlośćJM = " & NowySkladnik.IloscJM)
                                     Catch ex As Exception
 
-                                        NowySkladnik = NowaRecptura.Skladniki.AddNew
+                                        NowySkladnik = NowaReceptura.Skladniki.AddNew
                                         NowySkladnik.TwrID = Towar_skladnik.ID
                                         NowySkladnik.IloscJM = row_skladnik("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
                                         Try
@@ -192,11 +192,11 @@ Public Class Form1
                             ' Walks backwards so deleting item n does not shift the items still to
                             ' visit. With 3 components, deleting index 2 leaves indices 1 and 0 in
                             ' place.
-                            For n As Integer = NowaRecptura.Skladniki.Count - 1 To 0 Step -1
-                                Dim NowySkladnik As CDNTwrb1.ISkladnikReceptury = NowaRecptura.Skladniki.Item(n)
+                            For n As Integer = NowaReceptura.Skladniki.Count - 1 To 0 Step -1
+                                Dim NowySkladnik As CDNTwrb1.ISkladnikReceptury = NowaReceptura.Skladniki.Item(n)
                                 If Not TwrList.Contains(NowySkladnik.TwrID) Then
                                     Form_Status_Dodaj_Opis("#S     Kasowanie zbędnej pozycji receptury " & NowySkladnik.Towar.Akronim)
-                                    NowaRecptura.Skladniki.Delete(NowaRecptura.Skladniki.Item(n))
+                                    NowaReceptura.Skladniki.Delete(NowaReceptura.Skladniki.Item(n))
                                 End If
                             Next
                         Else
@@ -205,7 +205,7 @@ Public Class Form1
                         End If
                     Else
 
-                        If NowaRecpturaBool = True Then
+                        If NowaRecepturaBool = True Then
 
                             Form_Status_Dodaj_Opis("     Dodaję recepturę " & row("Kod receptury").ToString.Trim.ToUpper & " do towau: " & Towar.Kod)
 
@@ -221,7 +221,7 @@ Public Class Form1
                                     Dim NowySkladnik As CDNTwrb1.ISkladnikReceptury
                                     ' On a new recipe every sheet row adds a component, with no
                                     ' duplicate check.
-                                    NowySkladnik = NowaRecptura.Skladniki.AddNew
+                                    NowySkladnik = NowaReceptura.Skladniki.AddNew
                                     NowySkladnik.TwrID = Towar_skladnik.ID
                                     NowySkladnik.IloscJM = row_skladnik2("Ilość").ToString.Trim.ToUpper.Replace(".", ",")
 
