@@ -58,16 +58,16 @@ Public Class Form1
 
     Private Sub Dodaj_Twr_Recepture()
 
-        Dim nn As Integer = _DataTable.Rows.Count
-        Dim mm As Integer = 0
+        Dim ile_receptur As Integer = _DataTable.Rows.Count
+        Dim nr_receptury As Integer = 0
         ' Read once before the loop, so every recipe in one run gets the same default flag. " tak"
         ' gives 1, and anything not equal to TAK gives 0.
         Dim ust_domyslna As Integer = IIf(JK_Rejestry.Rejestr_Odczytaj("Czy ustawiać nową recepturę jako domyślną <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK", 1, 0)
         Dim rezultat As Boolean = False
         For Each row As System.Data.DataRow In _DataTable.Rows
 
-            mm += 1
-            TSL_Status.Text = "Status - import receptur (" & mm & " z " & nn & ")"
+            nr_receptury += 1
+            TSL_Status.Text = "Status - import receptur (" & nr_receptury & " z " & ile_receptur & ")"
 
 
             Try
