@@ -410,8 +410,8 @@ Public Class Form1
             ' files share this stamp so they pair up.
             Dim d As String = Format(Now, "yyyy_MM_dd HH_mm_ss")
 
-            Dim SWd As New StreamWriter((JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Nag_" & d & ".csv").ToString, True)
-            Dim SWs As New StreamWriter((JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Elem_" & d & ".csv").ToString, True)
+            Dim SWd As New StreamWriter(JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Nag_" & d & ".csv", True)
+            Dim SWs As New StreamWriter(JK_LastChar(FBD.SelectedPath, "\") & "Eksport_Elem_" & d & ".csv", True)
             Try
 
                 ' Only recipes of active goods are exported, ordered by good and recipe code. Demo
